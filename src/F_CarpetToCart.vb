@@ -92,7 +92,7 @@ Partial Public Class F_CarpetToCart
         tLineList.Clear
         tRefData.Clear
         If Not String.IsNullOrWhiteSpace(AppSettings.getSharedInstance.CartLine_Layername)
-            refresh(Me, AppSettings.getSharedInstance.CartLine_Layername)
+            myTools.refresh(Me, AppSettings.getSharedInstance.CartLine_Layername)
             TORTERIOAcConn.AcSendCommand("_REGEN" & vbCr)
         Else
             MsgBox("Kein Wagen-Linien-Layername definiert")
@@ -105,9 +105,9 @@ Partial Public Class F_CarpetToCart
     ''' </summary>
     Private Sub B_DrawLine_Click(sender As Object, e As EventArgs) Handles B_DrawLine.Click
         If Not String.IsNullOrWhiteSpace(AppSettings.getSharedInstance.CartLine_Layername) Then
-            refresh(Me, AppSettings.getSharedInstance.CartLine_Layername)
+            myTools.refresh(Me, AppSettings.getSharedInstance.CartLine_Layername)
             drawNewLine(Me,tRefData)
-            refresh(Me, AppSettings.getSharedInstance.CartLine_Layername)
+            myTools.refresh(Me, AppSettings.getSharedInstance.CartLine_Layername)
         Else
             MsgBox("Kein gültiger Wert für Wagen-Linienzug Layername in den Grundeinstellungen. Funktion abgebrochen.")
         End If
