@@ -402,8 +402,8 @@ Partial Public Class F_CarpetToCart
     End Sub
 
     ''' <summary>
-    ''' Marks multi-loaded carpets, then carpets on no cart, with the same symbol arguments. An
-    ''' empty list is skipped.
+    ''' Marks multi-loaded carpets with the double symbol (2), then carpets on no cart with the
+    ''' missing-assignment symbol (1). An empty list is skipped.
     ''' </summary>
     Private Sub B_CreateSymbols_Click(sender As Object, e As EventArgs) Handles B_CreateSymbols.Click
         Dim remIDs As New ObjectIdCollection
@@ -418,7 +418,7 @@ Partial Public Class F_CarpetToCart
             For Each curCarp in tOffLineCarpetList.Values
                 empIDs.Add(curCarp.ObjID)
             Next
-            warningSymbol(empIDs,2,Nothing,1)
+            warningSymbol(empIDs,1,Nothing,1)
         End If
     End Sub
 

@@ -147,8 +147,9 @@ Public Class myTools
     End Function
     ''' <summary>
     ''' Splits the selected carpets for one cart line. Item1 holds carpets whose roll start lies on
-    ''' a line vertex, keyed by vertex index so the order follows the line from the cart. Item2
-    ''' holds every other carpet, keyed 0, 1, 2 … in selection order.
+    ''' a line vertex, keyed by vertex index so the order follows the line from the cart, and each
+    ''' vertex without a carpet, with its position and no ObjectId. Item2 holds every other carpet,
+    ''' keyed 0, 1, 2 … in selection order.
     ''' </summary>
     Public Shared Function getIntersects(ByVal TrAct As Transaction, ByVal Line As myClasses.myLine, ByVal Selection As PromptSelectionResult) As Tuple(Of SortedList(Of Integer, myPtObjPair), SortedList(Of Integer, myPtObjPair))
         Dim retInterSortedList As New SortedList(Of Integer, myPtObjPair)
@@ -201,6 +202,9 @@ Public Class myTools
                     Cntr += 1
                 End If
 
+            Next
+            For Each V As KeyValuePair(Of Integer, Point3d) In VertexSortList
+                If Not retInterSortedList.ContainsKey(V.Key) Then retInterSortedList.Add(V.Key, New myPtObjPair(V.Value, Nothing))
             Next
         Catch ex As System.Exception
             Debug.Print("getIntersect Fehler: " & ex.Message)

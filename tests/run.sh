@@ -8,7 +8,7 @@ packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //'
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 export MONO_IOMAP=all
 set +e
-xvfb-run -a mono "$runner" tests/TORTERIO.Tests/bin/Debug/net48/TORTERIO.Tests.dll -parallel none | tee /tmp/torterio-tests.log
+xvfb-run -a mono "$runner" tests/TORTERIO.Tests/bin/Debug/net48/TORTERIO.Tests.dll -parallel none -noshadow | tee /tmp/torterio-tests.log
 rc=${PIPESTATUS[0]}
 set -e
 sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' /tmp/torterio-tests.log |

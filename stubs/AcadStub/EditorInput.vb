@@ -138,7 +138,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             Do
                 WriteMessage(vbLf & message)
                 Dim line = InputSource.Invoke()
-                If line IsNot Nothing Then Console.WriteLine(line)
                 If String.IsNullOrWhiteSpace(line) Then Return PromptStatus.Cancel
                 Dim parts = line.Split(","c).Select(Function(p) p.Trim).ToArray
                 Dim x, y, z As Double

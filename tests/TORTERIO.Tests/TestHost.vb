@@ -91,3 +91,20 @@ Public Module TestHost
         Return form.DGV_Result.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) Convert.ToString(c.Value, Globalization.CultureInfo.InvariantCulture)))).ToList
     End Function
 End Module
+
+Public Module DrawingHelpers
+    ''' <summary>The model space entities of that type in the active drawing.</summary>
+    Public Function ModelSpace(Of T As Entity)() As List(Of T)
+        Dim db = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Database
+        Using tr = db.TransactionManager.StartTransaction
+            Dim bt As BlockTable = tr.GetObject(db.BlockTableId, OpenMode.ForRead)
+            Dim ms As BlockTableRecord = tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForRead)
+            Return ms.Select(Function(id) tr.GetObject(id, OpenMode.ForRead)).OfType(Of T).ToList
+        End Using
+    End Function
+
+    ''' <summary>Raises a control's event as the user's click does, through its On... method.</summary>
+    Public Sub Raise(control As Control, method As String, args As EventArgs)
+        GetType(Control).GetMethod(method, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(control, {args})
+    End Sub
+End Module
