@@ -68,7 +68,7 @@ Partial Public Class F_CarpetToCart
             Dim dir As String = IO.Path.GetDirectoryName(TXT_SheetPath.Text)
             Dim dirExists As Boolean = My.Computer.FileSystem.DirectoryExists(dir)
             If dirExists Then
-                texPath = TXT_SheetPath.Text
+                texPath = dir
             End If
         End If
         Dim fBrowser As New OpenFileDialog() With {
@@ -174,7 +174,7 @@ Partial Public Class F_CarpetToCart
             Dim dir As String = IO.Path.GetDirectoryName(TXT_ExportPath.Text)
             Dim dirExists As Boolean = My.Computer.FileSystem.DirectoryExists(dir)
             If dirExists Then
-                texPath = TXT_ExportPath.Text
+                texPath = dir
             End If
         End If
         Dim fBrowser As New OpenFileDialog() With {
