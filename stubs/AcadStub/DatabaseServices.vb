@@ -525,6 +525,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return pRecords.FirstOrDefault(Function(r) Not r.IsErased AndAlso String.Equals(DirectCast(r.Target, SymbolTableRecord).Name, name, StringComparison.OrdinalIgnoreCase))
         End Function
         Public Function Add(record As SymbolTableRecord) As ObjectId
+            If String.IsNullOrWhiteSpace(record.Name) Then Throw New ArgumentException("eInvalidInput: empty name")
             If Has(record.Name) Then Throw New ArgumentException("eDuplicateRecordName: " & record.Name)
             pDatabase.Register(record, ObjectId)
             pRecords.Add(record.ObjectId)

@@ -4,8 +4,7 @@ Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
 Public Class DrawTests
     <Fact>
     Public Sub NewLineJoinsThePickedCartToItsCarpets()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
         ' cart 3, carpet 105, carpet 101 (on cart 1), carpet 105 again, carpet 104 (overflows cart 3's 0.5 m²)
         Typed("1,41", "39.5,43", "11,0.5", "39.5,43.5", "31,11")
         Dim r = Run(Sub() form.B_DrawLine.PerformClick())
@@ -22,8 +21,7 @@ Public Class DrawTests
 
     <Fact>
     Public Sub NewLineRefusesWhatItCannotDrawAndCommitsNothingWithoutCarpet()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
         Dim db = AcApp.DocumentManager.MdiActiveDocument.Database
         Dim clayer = db.Clayer, lines = ModelSpace(Of Polyline).Count
         Typed("")

@@ -4,8 +4,7 @@ Imports OfficeOpenXml
 Public Class ExportTests
     <Fact>
     Public Sub ExportWritesTheGridAndAddsOrReplacesItsSheet()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
         Dim xlsx = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".xlsx")
         form.TXT_ExportPath.Text = xlsx
         form.B_Export.PerformClick()

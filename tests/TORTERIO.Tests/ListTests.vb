@@ -19,8 +19,7 @@ Public Class ListTests
 
     <Fact>
     Public Sub EmptyVerticesAreListedAndTheZoomButtonsCentreTheView()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
         Assert.Equal({"(36,25,0)"}, form.LB_EmptyVerts.Items.Cast(Of Object).Select(Function(o) o.ToString))
 
         Assert.Equal({"Kein gültiger Punkt gewählt. Funktion abgebrochen"}, Zoom(form.B_ZoomPt).Messages)
@@ -43,8 +42,7 @@ Public Class ListTests
 
     <Fact>
     Public Sub ClicksOnCartsAndCarpetsMarkTheirPartners()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
         form.LB_Lines.SelectedItem = "1"
         Raise(form.LB_Lines, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
         Assert.Equal({"101", "102"}, Marked(form))
@@ -66,8 +64,7 @@ Public Class ListTests
 
     <Fact>
     Public Sub CarpetListFiltersFollowTheTwoChecks()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
         Dim shown = Function() form.LSTV_Carpets.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & If(i.BackColor = Color.FromArgb(255, 128, 128), " rot", "")).ToArray
         form.CHK_CarpInCart.Checked = False
         Assert.Equal({"105 rot"}, shown())

@@ -8,8 +8,7 @@ Public Class MarkTests
 
     <Fact>
     Public Sub ReloadMarksCarpetsOnNoCartAndOnSeveralCarts()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
         form.B_HatchReload.PerformClick()
         form.B_HatchReload.PerformClick()
         Assert.Equal({"(38,40,0)"}, Marks("WARN_FEHLT"))
@@ -42,8 +41,7 @@ Public Class MarkTests
 
     <Fact>
     Public Sub CreateMarksPutsEachListOnItsOwnLayer()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
         ' The button is hidden in the form; its click handler runs as a click would run it.
         GetType(Button).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form.B_CreateSymbols, {EventArgs.Empty})
         Assert.Equal({"(38,40,0)"}, Marks("WARN_FEHLT"))

@@ -7,8 +7,8 @@ Public Class ReloadTests
 
     <Fact>
     Public Sub ReloadListsCartsAndCarpetsAndFillsTheGrid()
-        Dim form As F_CarpetToCart = Nothing
-        Dim r = Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
+        Dim r = Run(Sub() form.B_Refresh.PerformClick())
         Assert.Equal({"1", "2", "3 (leer)"}, form.LB_Lines.Items.Cast(Of Object).Select(Function(o) o.ToString))
         Assert.Equal({"101", "102", "103", "104 rot", "105 rot"}, Items(form))
         Assert.Contains(r.Messages, Function(m) m.EndsWith("Keys: 104,"))
@@ -21,8 +21,7 @@ Public Class ReloadTests
 
     <Fact>
     Public Sub ReloadWithoutCartLineLayerShowsItsMessage()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = LoadedForm())
+        Dim form = LoadedForm()
         TORTERIO.myClasses.AppSettings.getSharedInstance.CartLine_Layername = ""
         Assert.Equal({"Kein Wagen-Linien-Layername definiert"}, Run(Sub() form.B_Refresh.PerformClick()).Messages)
         form.Close()

@@ -77,13 +77,15 @@ Public Module TestHost
         Return System.Windows.Forms.Application.OpenForms.OfType(Of F_CarpetToCart).Single
     End Function
 
-    ''' <summary>The form started on the example drawing with the example sheet, reloaded.</summary>
+    ''' <summary>The form started on the example drawing with the example sheet, reloaded; the
+    ''' messages on the way are closed.</summary>
     Public Function LoadedForm() As F_CarpetToCart
         Configure()
         OpenDrawing()
-        Dim form = StartForm()
+        Dim form As F_CarpetToCart = Nothing
+        Run(Sub() form = StartForm())
         form.TXT_SheetPath.Text = Example("Dicken.csv")
-        form.B_Refresh.PerformClick()
+        Run(Sub() form.B_Refresh.PerformClick())
         Return form
     End Function
 
