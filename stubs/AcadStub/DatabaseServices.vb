@@ -62,11 +62,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return Target IsNot Nothing AndAlso Target.IsErased
             End Get
         End Property
-        Public ReadOnly Property Database As Database
-            Get
-                Return Target?.Database
-            End Get
-        End Property
         Public ReadOnly Property ObjectClass As RXClass
             Get
                 Return New RXClass(Target.ClassName, Target.DxfName)

@@ -181,9 +181,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             view = New ViewTableRecord With {.Height = value.Height, .Width = value.Width, .Target = value.Target, .CenterPoint = value.CenterPoint}
             WriteMessage(String.Format(CultureInfo.InvariantCulture, "{0}Ansicht: Mitte {1}, Breite {2:0.###}, Höhe {3:0.###}", vbLf, view.Target + (New Point3d(view.CenterPoint.X, view.CenterPoint.Y, 0) - Point3d.Origin), view.Width, view.Height))
         End Sub
-        Public Function GetCurrentView() As ViewTableRecord
-            Return view
-        End Function
 
         Public Sub Regen()
             WriteMessage(vbLf & "Regenerieren des Modells.")

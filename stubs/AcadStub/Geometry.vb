@@ -44,9 +44,6 @@ Namespace Autodesk.AutoCAD.Geometry
         Public Function TransformBy(m As Matrix3d) As Vector3d
             Return New Vector3d(m(0, 0) * X + m(0, 1) * Y + m(0, 2) * Z, m(1, 0) * X + m(1, 1) * Y + m(1, 2) * Z, m(2, 0) * X + m(2, 1) * Y + m(2, 2) * Z)
         End Function
-        Public Shared Operator -(v As Vector3d) As Vector3d
-            Return New Vector3d(-v.X, -v.Y, -v.Z)
-        End Operator
     End Structure
 
     Public Structure Point3d
@@ -109,7 +106,6 @@ Namespace Autodesk.AutoCAD.Geometry
                 Return m(row, column)
             End Get
         End Property
-        Public Shared ReadOnly Property Identity As Matrix3d = New Matrix3d(New Double(,) {{1, 0, 0, 0}, {0, 1, 0, 0}, {0, 0, 1, 0}, {0, 0, 0, 1}})
         Public Shared Function Displacement(v As Vector3d) As Matrix3d
             Return New Matrix3d(New Double(,) {{1, 0, 0, v.X}, {0, 1, 0, v.Y}, {0, 0, 1, v.Z}, {0, 0, 0, 1}})
         End Function
