@@ -1038,6 +1038,7 @@ Public Class myTools
             ' they are refilled.
             Form.LB_Lines.Items.Clear()                                                                         'All Listboxes & Coll vars reset
             Form.LSTV_Carpets.Items.Clear()
+            Form.LB_EmptyVerts.Items.Clear()
             Form.tOnLineCarpList.Clear()
             Form.tOnMultLineCarpList.Clear()
             Form.tOffLineCarpetList.Clear()
@@ -1173,7 +1174,6 @@ Public Class myTools
 
 
                     If EmptyVerticesList.Count > 0 Then
-                        Form.LB_EmptyVerts.Items.Clear()
                         Dim EmptyVertexCount As Integer = 0
                         For Each Vertex As Point3d In EmptyVerticesList
                             Form.LB_EmptyVerts.Items.Add(Vertex)

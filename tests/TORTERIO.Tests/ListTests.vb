@@ -37,6 +37,9 @@ Public Class ListTests
         form.LSTV_Carpets.Items(0).Selected = True
         Assert.Contains("Ansicht: Mitte (12,1,0), Breite 5.714, Höhe 2.857", Zoom(form.B_ZoomCarp).Console)
         Assert.True(ModelSpace(Of BlockReference).Single(Function(b) b.Position.ToString = "(10,0,0)").IsHighlighted)
+        TORTERIO.myClasses.AppSettings.getSharedInstance.CartLine_Layername = "NIX"
+        Run(Sub() form.B_Refresh.PerformClick())
+        Assert.Empty(form.LB_EmptyVerts.Items)
         form.Close()
     End Sub
 
