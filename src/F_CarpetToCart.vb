@@ -224,7 +224,7 @@ Partial Public Class F_CarpetToCart
                     LSTV_Carpets.Items.Item(lstvIndex).BackColor = Color.LightSteelBlue
                 Next
                 If lineList.Count > 0 Then
-                    LSTV_Carpets.Items(0).Selected = True
+                    LSTV_Carpets.Items(lineList(0)).Selected = True
                     LSTV_Carpets.EnsureVisible(lineList(0))
                 End If
             Catch ex As Exception
@@ -356,18 +356,18 @@ Partial Public Class F_CarpetToCart
             Dim carpIn As Boolean = CHK_CarpInCart.Checked
             Dim carpNotIn As Boolean = CHK_CarpNotInCart.Checked
             .Items.Clear()
-            ' Both checked shows every carpet: red if on no single cart, orange if on several.
+            ' Both checked shows every carpet: orange if on several carts, red if on none.
             ' Both unchecked leaves the list empty.
             If carpIn And carpNotIn
                 For Each curCarp In tAllCarpList.Values
                     Dim carpLVI As New ListViewItem(curCarp.Pos)
                     carpLVI.SubItems.Add(curCarp.Pos)
-                    ' The red check comes first, so a carpet that is in the multi list but not in
-                    ' tOnLineCarpList shows red, not orange.
-                    If Not tOnLineCarpList.ContainsKey(curCarp.Pos)
-                        carpLVI.BackColor = Color.FromArgb(255, 128, 128)
-                    ElseIf tOnMultLineCarpList.ContainsKey(curCarp.Pos)
+                    ' The orange check comes first, since refresh removes carpets on several carts
+                    ' from tOnLineCarpList.
+                    If tOnMultLineCarpList.ContainsKey(curCarp.Pos)
                         carpLVI.BackColor = Color.Orange
+                    ElseIf Not tOnLineCarpList.ContainsKey(curCarp.Pos)
+                        carpLVI.BackColor = Color.FromArgb(255, 128, 128)
                     End If
                     LSTV_Carpets.Items.Add(carpLVI)
                 Next

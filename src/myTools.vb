@@ -302,8 +302,8 @@ Public Class myTools
             Dim CartArea As Double
             ' Core and area come from the cart's attributes. An empty or non-numeric value throws
             ' here, and refresh's handler then skips the rest of the refresh.
-            TmpCore = Double.Parse(Line.Value.Cart.Core.Replace(",", "."))
-            CartArea = Double.Parse(Line.Value.Cart.Area.Replace(",", "."))
+            TmpCore = Double.Parse(Line.Value.Cart.Core.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
+            CartArea = Double.Parse(Line.Value.Cart.Area.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
             For Each Carpet As myCarpet In CarpList.Values 'Für alle Teppiche der zuvor erstellten Teppichliste wird nun die Zeile ermittelt
                 RowCount += 1
 
@@ -314,15 +314,13 @@ Public Class myTools
                 ' A length of 0 (readObjects leaves 0 for a missing or unparseable attribute)
                 ' stops this line's rows and makes the call return False.
                 If RowCarpetLength > 0 Then
-                    ' VB keeps a block-local variable that has no initializer across loop
-                    ' iterations. If this carpet's name has no sheet row, the previous carpet's
-                    ' thickness is used, and 0 for the first carpet.
-                    Dim TmpThickness As Double
+                    ' A carpet whose name has no sheet row gets thickness 0.
+                    Dim TmpThickness As Double = 0
                     For Each Element As KeyValuePair(Of String, String) In RefData
                         If RowCarpetName = Element.Key Then
                             ' Sheet keys are unique, so at most one row matches; its comma decimal
                             ' is turned into a point before parsing.
-                            TmpThickness = Double.Parse(Element.Value.Replace(",", "."))
+                            TmpThickness = Double.Parse(Element.Value.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
                         End If
 
                     Next
@@ -417,11 +415,14 @@ Public Class myTools
                     Dim Carpet As New myCarpet(CarpType, CarpLength, CarpPosNr, CarpName, CarpMaterial, InCartIndex, MyLn, CartNumber)
 
 
-                    ' The result is keyed by POS, which must be an integer and unique. A
-                    ' non-numeric or repeated POS throws, and the Catch below then returns only
-                    ' the carpets read so far. Carpets without a POS fall back to their index in
-                    ' Objects.
-                    If Not String.IsNullOrWhiteSpace(Carpet.Pos) Then retCarpetList.Add(Integer.Parse(Carpet.Pos), Carpet) Else retCarpetList.Add(Carpet.Index, Carpet)
+                    ' The result is keyed by POS, which must be an integer and unique. A carpet
+                    ' with a non-numeric or repeated POS is left out, and the others are still
+                    ' read. Carpets without a POS fall back to their index in Objects.
+                    Try
+                        If Not String.IsNullOrWhiteSpace(Carpet.Pos) Then retCarpetList.Add(Integer.Parse(Carpet.Pos), Carpet) Else retCarpetList.Add(Carpet.Index, Carpet)
+                    Catch ex As System.Exception
+                        Debug.Print("readObjects Fehler, POS " & Carpet.Pos & ": " & ex.Message)
+                    End Try
 
 
                 End If
@@ -581,8 +582,8 @@ Public Class myTools
                                 If Not Form.tOnLineCarpList.ContainsKey(CarpetPos) AndAlso Not CurrentCarpetIDCollVertex.Contains(CarpetLine) Then
                                     'after above check add carpet to coll
                                     Dim CarpetCoord As Point2d = getRollStart(MyTrans, CarpetBlock).Convert2d(New Plane)
-                                    ' An Origin result from getRollStart means no roll start
-                                    ' point, so the insertion point is used instead.
+                                    ' getRollStart gives the insertion point when there is no roll
+                                    ' start point; an Origin result takes the insertion point too.
                                     If Not CarpetCoord.IsEqualTo(Point2d.Origin) Then
                                         myPolyline.AddVertexAt(myPolyline.NumberOfVertices, CarpetCoord, 0, 0, 0)
                                     Else
@@ -607,13 +608,12 @@ Public Class myTools
                                     Dim CarpetType As String = TORTERIOAcTools.BlockRefGetAttValue(MyTrans, CarpetBlock.AttributeCollection, CarpType)
 
                                     If CarpetLengthVal > 0 Then
-                                        ' As in generateGrid, TmpThickness is not reset between
-                                        ' picks. A carpet type missing from the sheet reuses the
-                                        ' thickness of the previous pick, and 0 on the first.
-                                        Dim TmpThickness As Double
+                                        ' As in generateGrid, a carpet type missing from the
+                                        ' sheet gets thickness 0.
+                                        Dim TmpThickness As Double = 0
                                         For Each Element As KeyValuePair(Of String, String) In RefData
                                             If CarpetType = Element.Key Then
-                                                TmpThickness = Double.Parse(Element.Value.Replace(",", "."))
+                                                TmpThickness = Double.Parse(Element.Value.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)
                                             End If
                                         Next
                                         Dim Diameter As Double = carpetDiameter(CarpetLengthVal, CarpetCore, TmpThickness)
@@ -637,6 +637,7 @@ Public Class myTools
                                         activeDocument.Editor.WriteMessage(vbLf & "Kumulierte Fläche: " & Format(AreaSum, strFormat))
                                     Else
                                         MsgBox("Teppichblock liefert ungültige Länge (<= 0), Funktion abgebrochen!")
+                                        Exit Try
                                     End If
                                 Else
                                     activeDocument.Editor.WriteMessage(vbLf & "Teppichblock liegt bereits auf einem Wagen")
@@ -687,12 +688,11 @@ Public Class myTools
 
     End Function
     ''' <summary>
-    ''' Returns a carpet's roll start in world coordinates. It returns Point3d.Origin when the block
-    ''' has no RSP attribute or its definition has no POINT away from the origin; drawNewLine then
-    ''' falls back to the insertion point.
+    ''' Returns a carpet's roll start in world coordinates. It returns the insertion point when the
+    ''' block has no RSP attribute or its definition has no POINT away from the origin.
     ''' </summary>
     Public Shared Function getRollStart(ByRef TrAct As Transaction, ByRef Carpet As BlockReference) As Point3d 'Rollenanfang anhand des Attributs RSP
-        Dim RollStartPnt As Point3d = Point3d.Origin 'Standard - Teppichblockeinfügepunkt
+        Dim RollStartPnt As Point3d = Carpet.Position 'Standard - Teppichblockeinfügepunkt
         Dim attCol As AttributeCollection = Carpet.AttributeCollection 'BlockReferenzattribute
         Dim BlockDef As BlockTableRecord = TORTERIOAcTools.getBlockDef(TrAct, Carpet, OpenMode.ForRead, True) 'Blockdefinition
         Dim PointPosInDef As Point3d = Point3d.Origin 'RollenstartPunkt in der Zeichnung des Ursprungsblocks
@@ -1019,8 +1019,9 @@ Public Class myTools
                             MyLn = New myLine(LIndex, lineObjID, PolyVertices, LineCartObj, 0)
                         End If
 
-                        ' If two lines start at the same cart, only the first is kept.
-                        If Not LineList.ContainsKey(LineCart) Then
+                        ' If two lines start at the same cart, only the first is kept. Polylines
+                        ' of other kinds (MyLn Nothing) are passed over.
+                        If MyLn IsNot Nothing AndAlso Not LineList.ContainsKey(LineCart) Then
                             LineList.Add(LineCart, MyLn)
                         End If
                     End If
@@ -1211,10 +1212,10 @@ Public Class myTools
             For Each AcarpEl As KeyValuePair(Of String, myCarpet) In Form.tAllCarpList
                 Dim rowItem As New ListViewItem(AcarpEl.Key)
                 rowItem.SubItems.Add(AcarpEl.Key)
-                If Not Form.tOnLineCarpList.ContainsKey(AcarpEl.Key) Then 'Teppich liegt nicht auf einer Linie
-                    rowItem.BackColor = System.Drawing.Color.FromArgb(255, 128, 128)
-                ElseIf Form.tOnMultLineCarpList.ContainsKey(AcarpEl.Key) Then 'Teppich liegt auf mehreren Linien
+                If Form.tOnMultLineCarpList.ContainsKey(AcarpEl.Key) Then 'Teppich liegt auf mehreren Linien
                     rowItem.BackColor = System.Drawing.Color.Orange
+                ElseIf Not Form.tOnLineCarpList.ContainsKey(AcarpEl.Key) Then 'Teppich liegt nicht auf einer Linie
+                    rowItem.BackColor = System.Drawing.Color.FromArgb(255, 128, 128)
                 End If
 
                 Form.LSTV_Carpets.Items.Add(rowItem)
@@ -1423,9 +1424,10 @@ Public Class myTools
         Dim fi As FileInfo
         fi = New FileInfo(Path)
 
+        Dim pkg As ExcelPackage = Nothing
         Try
             Dim ws As ExcelWorksheet = Nothing
-            Dim pkg = New ExcelPackage(fi)
+            pkg = New ExcelPackage(fi)
 
             For Each eWS As ExcelWorksheet In pkg.Workbook.Worksheets
                 If eWS.Name = sheetname Then
@@ -1472,7 +1474,10 @@ Public Class myTools
         Catch ex As System.Exception
             Debug.Print("export fehler: " & ex.Message)
         Finally
-
+            If pkg IsNot Nothing Then
+                pkg.Dispose()
+                pkg = Nothing
+            End If
         End Try
 
         Return Result

@@ -341,6 +341,21 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
     End Class
 
+    ''' <summary>An old-style 2D polyline, kept only as its vertices.</summary>
+    Public Class Polyline2d
+        Inherits Entity
+        Friend pVertices As New List(Of Point3d)
+        Friend Overrides ReadOnly Property DxfName As String = "POLYLINE"
+        Friend Overrides ReadOnly Property Points As IEnumerable(Of Point3d)
+            Get
+                Return pVertices
+            End Get
+        End Property
+        Public Overrides Sub TransformBy(m As Matrix3d)
+            pVertices = pVertices.Select(Function(p) p.TransformBy(m)).ToList
+        End Sub
+    End Class
+
     Public Class Hatch
         Inherits Entity
         ''' <summary>Stand-in only: the single boundary loop.</summary>

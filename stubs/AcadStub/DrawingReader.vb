@@ -10,6 +10,7 @@
 '   POINT layer x,y
 '   CIRCLE layer x,y radius
 '   POLYLINE layer x,y x,y ...
+'   POLYLINE2D layer x,y x,y ...  an old-style 2D polyline
 '   HATCH layer x,y x,y x,y ...   a solid hatch inside that boundary
 '   TEXT layer x,y text
 '   ATTDEF layer tag x,y [default] [CONSTANT]
@@ -55,6 +56,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                                 pl.AddVertexAt(pl.NumberOfVertices, Pt(p).Convert2d(New Plane), 0, 0, 0)
                             Next
                             e = pl
+                        Case "POLYLINE2D" : e = New Polyline2d With {.pVertices = w.Skip(2).Select(AddressOf Pt).ToList}
                         Case "HATCH"
                             Dim h As New Hatch
                             h.SetHatchPattern(HatchPatternType.PreDefined, "SOLID")

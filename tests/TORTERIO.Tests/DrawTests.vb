@@ -20,6 +20,26 @@ Public Class DrawTests
     End Sub
 
     <Fact>
+    Public Sub SheetThicknessWithCommaCountsOnAGermanSystem()
+        Dim sheet = Path.GetTempFileName()
+        File.WriteAllText(sheet, "Typ;Dicke (mm);Gewicht (kg/m2)" & vbLf & "Velours;12,5;1,2" & vbLf & "Schlinge;8;1,0" & vbLf)
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Dim form = LoadedForm()
+            form.TXT_SheetPath.Text = sheet
+            ' cart 3, carpet 105
+            Typed("1,41", "39.5,43")
+            Assert.Contains("Kumulierte Fläche: 0,408m2", Run(Sub() form.B_DrawLine.PerformClick()).Console)
+            Assert.Equal("1|101|30|Velours|10|0.698|0.487", Rows(form)(0))
+            form.Close()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            File.Delete(sheet)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NewLineRefusesWhatItCannotDrawAndCommitsNothingWithoutCarpet()
         Dim form = LoadedForm()
         Dim db = AcApp.DocumentManager.MdiActiveDocument.Database

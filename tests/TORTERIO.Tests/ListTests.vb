@@ -50,6 +50,9 @@ Public Class ListTests
         Raise(form.LB_Lines, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
         Assert.Equal({"101", "102"}, Marked(form))
         Assert.Equal({"101", "102"}, RowsIn(form, Orange))
+        form.LB_Lines.SelectedItem = "2"
+        Raise(form.LB_Lines, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+        Assert.Equal({"103"}, form.LSTV_Carpets.SelectedItems.Cast(Of ListViewItem).Select(Function(i) i.Text))
         form.LB_Lines.SelectedItem = "3 (leer)"
         Raise(form.LB_Lines, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
         Assert.Empty(Marked(form))
@@ -68,7 +71,7 @@ Public Class ListTests
     <Fact>
     Public Sub CarpetListFiltersFollowTheTwoChecks()
         Dim form = LoadedForm()
-        Dim shown = Function() form.LSTV_Carpets.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & If(i.BackColor = Color.FromArgb(255, 128, 128), " rot", "")).ToArray
+        Dim shown = Function() Listed(form)
         form.CHK_CarpInCart.Checked = False
         Assert.Equal({"105 rot"}, shown())
         form.CHK_CarpNotInCart.Checked = False
@@ -76,7 +79,7 @@ Public Class ListTests
         form.CHK_CarpInCart.Checked = True
         Assert.Equal({"101", "102", "103"}, shown())
         form.CHK_CarpNotInCart.Checked = True
-        Assert.Equal({"101", "102", "103", "104 rot", "105 rot"}, shown())
+        Assert.Equal({"101", "102", "103", "104 orange", "105 rot"}, shown())
         form.Close()
     End Sub
 End Class

@@ -1,22 +1,43 @@
 Imports System.Drawing
+Imports System.IO
 
 Public Class ReloadTests
-    Private Shared Function Items(form As F_CarpetToCart) As List(Of String)
-        Return form.LSTV_Carpets.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & If(i.BackColor = Color.FromArgb(255, 128, 128), " rot", "")).ToList
-    End Function
-
     <Fact>
     Public Sub ReloadListsCartsAndCarpetsAndFillsTheGrid()
         Dim form = LoadedForm()
         Dim r = Run(Sub() form.B_Refresh.PerformClick())
         Assert.Equal({"1", "2", "3 (leer)"}, form.LB_Lines.Items.Cast(Of Object).Select(Function(o) o.ToString))
-        Assert.Equal({"101", "102", "103", "104 rot", "105 rot"}, Items(form))
+        Assert.Equal({"101", "102", "103", "104 orange", "105 rot"}, Listed(form))
         Assert.Contains(r.Messages, Function(m) m.EndsWith("Keys: 104,"))
         Assert.Equal({"1|101|30|Velours|10|0.626|0.392", "1|102|30|Velours|10|0.626|0.392", "1|104|30|Velours|10|0.626|0.392", "|||||Summe: |1.176",
                       "2|103|20|Schlinge|10|0.462|0.213", "2|104|30|Velours|10|0.626|0.392", "|||||Summe: |0.605"}, Rows(form))
         Dim red = form.DGV_Result.Rows.Cast(Of DataGridViewRow).Select(Function(row) row.DefaultCellStyle.ForeColor = Color.Red)
         Assert.Equal({False, False, True, True, False, False, False}, red)
         form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ReloadTakesOddCarpetsAndPassesOverOldPolylines()
+        ' An old-style polyline on the cart line layer, a carpet block without roll start point on
+        ' cart 2's last vertex, and a carpet with a non-numeric POS before the others.
+        Dim dwg = Path.GetTempFileName()
+        File.WriteAllText(dwg, File.ReadAllText(Example("Beispiel.dwg")).
+            Replace("INSERT TEPPICH Teppich 10,0 ", String.Join(vbLf, "BLOCK Rolle", "POLYLINE 0 -2,-1 2,-1 2,1 -2,1 -2,-1", "ATTDEF 0 TYP 0,0", "ATTDEF 0 POS 0,0",
+                    "ATTDEF 0 LAENGE 0,0", "END", "INSERT TEPPICH Rolle 36,25 TYP=Schlinge POS=106 LAENGE=20", "INSERT TEPPICH Teppich 50,0 TYP=Velours POS=X LAENGE=30",
+                    "INSERT TEPPICH Teppich 10,0 ")).
+            Replace("POLYLINE WAGENLINIE 0,0 ", "POLYLINE2D WAGENLINIE 0,0 5,5" & vbLf & "POLYLINE WAGENLINIE 0,0 "))
+        Configure()
+        OpenDrawing(dwg)
+        Dim form As F_CarpetToCart = Nothing
+        Run(Sub() form = StartForm())
+        form.TXT_SheetPath.Text = Example("Dicken.csv")
+        Run(Sub() form.B_Refresh.PerformClick())
+        Assert.Equal({"1", "2", "3 (leer)"}, form.LB_Lines.Items.Cast(Of Object).Select(Function(o) o.ToString))
+        Assert.Equal({"101", "102", "103", "104 orange", "105 rot", "106"}, Listed(form))
+        Assert.Empty(form.LB_EmptyVerts.Items)
+        Assert.Equal("2|106|20|Schlinge|10|0.462|0.213", Rows(form)(6))
+        form.Close()
+        File.Delete(dwg)
     End Sub
 
     <Fact>

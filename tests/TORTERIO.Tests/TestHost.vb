@@ -89,6 +89,11 @@ Public Module TestHost
         Return form
     End Function
 
+    ''' <summary>The carpet list, each marked " rot" (on no cart) or " orange" (on several).</summary>
+    Public Function Listed(form As F_CarpetToCart) As String()
+        Return form.LSTV_Carpets.Items.Cast(Of ListViewItem).Select(Function(i) i.Text & If(i.BackColor = Drawing.Color.FromArgb(255, 128, 128), " rot", If(i.BackColor = Drawing.Color.Orange, " orange", ""))).ToArray
+    End Function
+
     Public Function Rows(form As F_CarpetToCart) As List(Of String)
         Return form.DGV_Result.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) Convert.ToString(c.Value, Globalization.CultureInfo.InvariantCulture)))).ToList
     End Function
