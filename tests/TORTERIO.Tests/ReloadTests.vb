@@ -26,12 +26,7 @@ Public Class ReloadTests
                     "ATTDEF 0 LAENGE 0,0", "END", "INSERT TEPPICH Rolle 36,25 TYP=Schlinge POS=106 LAENGE=20", "INSERT TEPPICH Teppich 50,0 TYP=Velours POS=X LAENGE=30",
                     "INSERT TEPPICH Teppich 10,0 ")).
             Replace("POLYLINE WAGENLINIE 0,0 ", "POLYLINE2D WAGENLINIE 0,0 5,5" & vbLf & "POLYLINE WAGENLINIE 0,0 "))
-        Configure()
-        OpenDrawing(dwg)
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = StartForm())
-        form.TXT_SheetPath.Text = Example("Dicken.csv")
-        Run(Sub() form.B_Refresh.PerformClick())
+        Dim form = LoadedForm(dwg)
         Assert.Equal({"1", "2", "3 (leer)"}, form.LB_Lines.Items.Cast(Of Object).Select(Function(o) o.ToString))
         Assert.Equal({"101", "102", "103", "104 orange", "105 rot", "106"}, Listed(form))
         Assert.Empty(form.LB_EmptyVerts.Items)

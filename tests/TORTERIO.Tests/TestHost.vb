@@ -77,11 +77,11 @@ Public Module TestHost
         Return System.Windows.Forms.Application.OpenForms.OfType(Of F_CarpetToCart).Single
     End Function
 
-    ''' <summary>The form started on the example drawing with the example sheet, reloaded; the
-    ''' messages on the way are closed.</summary>
-    Public Function LoadedForm() As F_CarpetToCart
+    ''' <summary>The form started on the drawing (the example when none is named) with the example
+    ''' sheet, reloaded; the messages on the way are closed.</summary>
+    Public Function LoadedForm(Optional drawing As String = Nothing) As F_CarpetToCart
         Configure()
-        OpenDrawing()
+        OpenDrawing(drawing)
         Dim form As F_CarpetToCart = Nothing
         Run(Sub() form = StartForm())
         form.TXT_SheetPath.Text = Example("Dicken.csv")
