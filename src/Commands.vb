@@ -1,5 +1,4 @@
 Imports Autodesk.AutoCAD.Runtime
-Imports TORTERIOMessaging
 Imports TORTERIO.TORTERIOAcadConn
 
 Public Class Commands

@@ -1,5 +1,3 @@
-Imports myClasses
-Imports myTools
 Imports TORTERIO.TORTERIOAcadConn
 Imports Autodesk.AutoCAD.ApplicationServices.Core
 

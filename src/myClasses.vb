@@ -6,7 +6,6 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
 Imports System.Collections.Generic
-Imports TORTERIOAcadConn
 Imports System.ComponentModel
 
 Public Class myClasses
