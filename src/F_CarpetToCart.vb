@@ -29,7 +29,6 @@ Partial Public Class F_CarpetToCart
     Private Sub F_CarpetToCart_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = Reflection.Assembly.GetExecutingAssembly().GetName().Name
         PG_Settings.SelectedObject = AppSettings.getSharedInstance
-        Dim texPath As String = My.Computer.FileSystem.CombinePath(My.Application.Info.DirectoryPath, "..\")
         Dim importPath = My.Settings.SheetPath
         Dim exportpath as string = MY.Settings.ExportPath
         ' A stored path is restored only if the file still exists, so a moved or deleted file
@@ -76,7 +75,6 @@ Partial Public Class F_CarpetToCart
         .Multiselect = False}
         If fBrowser.ShowDialog = DialogResult.OK Then
             TXT_SheetPath.Text = fBrowser.FileName
-            Dim sheetPath As String = TXT_SheetPath.Text
         End If
     End Sub
 
@@ -182,7 +180,6 @@ Partial Public Class F_CarpetToCart
         .Multiselect = False}
         If fBrowser.ShowDialog = DialogResult.OK Then
             TXT_ExportPath.Text = fBrowser.FileName
-            Dim sheetPath As String = TXT_ExportPath.Text
         End If
     End Sub
 

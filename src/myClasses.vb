@@ -113,7 +113,6 @@ Public Class myClasses
         Public Sub New(ByVal Name As String, ByVal Length As Double, ByVal Pos As String, ByVal Core As String, ByVal Thick As String, ByVal Index As Integer, ByVal ObjID As ObjectId, ByVal Cart As Integer)
             pName = Name
             pLength = Length
-            pWidth = Width
             pIndex = Index
             pPos = Pos
             pCore = Core

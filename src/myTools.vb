@@ -40,12 +40,10 @@ Public Class myTools
             }
         End If
 
-        Dim filterLayer As String = ""
-        filterLayer = LineLayer
         Dim Filter(2) As TypedValue
         Filter(0) = New TypedValue(DxfCode.Start, "*POLYLINE*")
         Filter(1) = New TypedValue(DxfCode.LayoutName, "Model")
-        Filter(2) = New TypedValue(DxfCode.LayerName, filterLayer)
+        Filter(2) = New TypedValue(DxfCode.LayerName, LineLayer)
         Dim SelectionFilter As New SelectionFilter(Filter)
 
         If UserSelects Then
@@ -64,7 +62,6 @@ Public Class myTools
         Dim retCart As myClasses.myCart = Nothing
         Dim retCartList As New SortedList(Of String, myClasses.myCart)
         Dim cartSelection As PromptSelectionResult = Nothing
-        Dim cartBlockName As String = AppSettings.getSharedInstance.CartLayername
 
         Dim activeDocument = Core.Application.DocumentManager.MdiActiveDocument
         Dim objFilter(2) As TypedValue
@@ -155,15 +152,11 @@ Public Class myTools
         Dim retInterSortedList As New SortedList(Of Integer, myPtObjPair)
         Dim MultiInterSortedList As New SortedList(Of Integer, myPtObjPair)
         Dim oBlockReference As BlockReference = Nothing
-        Dim TmpStr As String = ""
         Try
 
             Dim RollenLinie As Polyline = TrAct.GetObject(Line.ObjID, OpenMode.ForRead)
-            Dim PolyVertices As Integer = RollenLinie.NumberOfVertices
-            Dim interMarker As PromptSelectionResult = Nothing
 
             Dim LineConnList As New List(Of ObjectId)
-            Dim OffLineList As New List(Of ObjectId)
             Dim Cntr As Integer = 0
             Dim VertexSortList As New SortedList(Of Integer, Point3d)
             ' Vertex 0 is skipped because it is the cart's insertion point: drawNewLine starts the
@@ -197,7 +190,6 @@ Public Class myTools
                 End If
                 'sobald linie für gegebene V nicht in linienliste ist, muss teppich abfrage stimmen
                 If Not LineConnList.Contains(oBlockReference.ObjectId) Then
-                    OffLineList.Add(oBlockReference.ObjectId)
                     MultiInterSortedList.Add(Cntr, New myPtObjPair(oBlockReference.Position, oBlockReference.ObjectId))
                     Cntr += 1
                 End If
@@ -227,8 +219,6 @@ Public Class myTools
         Using parser
             parser.TextFieldType = FileIO.FieldType.Delimited
             parser.SetDelimiters(";")
-            Dim Rolle As String
-            Dim GewichtKgProM2 As String
             Dim currentRow As String()
 
             'Loop through all fields in the file. 
@@ -558,7 +548,6 @@ Public Class myTools
                 Dim Core As String = AppSettings.getSharedInstance.Core
                 Dim CarpType As String = AppSettings.getSharedInstance.CarpType_AttrName
                 Dim strFormat As String = "0.000m2"
-                Dim CarpetConnVerticesList As New Autodesk.AutoCAD.DatabaseServices.ObjectIdCollection
                 Dim CartLine As ObjectId = TORTERIOAcTools.selectSingle_byBlockName(MyTrans, activeDocument, CarpetBLName, "Wagen als Startpunkt wählen: ")
                 If CartLine.IsValid AndAlso Not CartLine.IsErased Then
                     Dim CartBlock As BlockReference = MyTrans.GetObject(CartLine, OpenMode.ForRead)
@@ -882,7 +871,6 @@ Public Class myTools
         Dim ZoomCenter As Geometry.Point3d
         Dim ZoomHeight As Double = 2
         Dim ZoomWidth As Double = 2
-        tID = Nothing
 
         Select Case Type
             Case "Point"
@@ -976,7 +964,6 @@ Public Class myTools
         Dim activeDocument As Document = Core.Application.DocumentManager.MdiActiveDocument
         Dim Database As Database = activeDocument.Database
         Dim MyTrans As Transaction = Nothing
-        Dim BlockTbl As ObjectId = Database.BlockTableId
         Dim LineSelection As PromptSelectionResult = Nothing
         Dim LineList As SortedList(Of Integer, myLine)
         Try
@@ -1081,12 +1068,10 @@ Public Class myTools
 
                     For Each Line As KeyValuePair(Of Integer, myLine) In LineList
 
-                        Dim Intersects As New SortedList(Of Integer, myPtObjPair)                               'Intersects is the list of carpoints intersection line
                         LineCounter += 1
                         Form.LB_Lines.Items.Add(Line.Value.Cart.ID)
-                        Dim LineIntersections As New SortedList(Of Integer, myPtObjPair)
-                        LineIntersections = getIntersects(MyTrans, Line.Value, CarpetSelection).Item1               'On Line Intersects
-                        Intersects = getIntersects(MyTrans, Line.Value, CarpetSelection).Item2                      'Carpets not on the line
+                        Dim LineIntersections As SortedList(Of Integer, myPtObjPair) = getIntersects(MyTrans, Line.Value, CarpetSelection).Item1               'On Line Intersects
+                        Dim Intersects As SortedList(Of Integer, myPtObjPair) = getIntersects(MyTrans, Line.Value, CarpetSelection).Item2                      'Carpets not on the line
 
                         'Delete entries from CarpList. If there are isolated carpets between line carpets we delete them
                         Dim LineIntersectCarpList As SortedList(Of Integer, myCarpet) = readObjects(MyTrans, Intersects, RefData)
@@ -1151,14 +1136,12 @@ Public Class myTools
                         MsgBox("Wagen zu Teppich Verbindungen ... offensichtlich Strukturfehler, ein Teppich auf mehreren Wagen" & vbCrLf & "Keys: " & Key)
                     End If
 
-                    Dim OnLineMultCoordHatchColl As New Autodesk.AutoCAD.DatabaseServices.ObjectIdCollection
                     For Each Item As myCarpet In LineAllCarpets.Values
                         If Not String.IsNullOrWhiteSpace(Item.Pos) Then
                             If Not Form.tOnLineCarpList.ContainsKey(Item.Pos) Then
                                 Form.tOnLineCarpList.Add(Item.Pos, Item)
                             Else
                                 Form.tOnMultLineCarpList.Add(Item.Pos, Item)
-                                OnLineMultCoordHatchColl.Add(Item.ObjID)
                             End If
                             If Not Form.tAllCarpList.ContainsKey(Item.Pos) Then
                                 Form.tAllCarpList.Add(Item.Pos, Item)
@@ -1175,7 +1158,6 @@ Public Class myTools
 
 
                     If EmptyVerticesList.Count > 0 Then
-                        Dim EmptyVertexCount As Integer = 0
                         For Each Vertex As Point3d In EmptyVerticesList
                             Form.LB_EmptyVerts.Items.Add(Vertex)
                         Next
@@ -1185,11 +1167,9 @@ Public Class myTools
                 End If
             Else
                 ' With no cart lines every carpet is off-line.
-                Dim AllCarpetIntersects As New SortedList(Of Integer, myPtObjPair)
-                AllCarpetIntersects = getAllCarpets(MyTrans, CarpetSelection)
+                Dim AllCarpetIntersects As SortedList(Of Integer, myPtObjPair) = getAllCarpets(MyTrans, CarpetSelection)
                 CarpList = readObjects(MyTrans, AllCarpetIntersects, RefData)
             End If
-            Dim CarpIDColl As New Autodesk.AutoCAD.DatabaseServices.ObjectIdCollection
             For Each Item As myCarpet In CarpList.Values
                 If Not String.IsNullOrWhiteSpace(Item.Pos) Then
                     If Not Form.tAllCarpList.ContainsKey(Item.Pos) Then
@@ -1198,7 +1178,6 @@ Public Class myTools
                     If Not Form.tOffLineCarpetList.ContainsKey(Item.Pos) Then
                         Form.tOffLineCarpetList.Add(Item.Pos, Item)  'Liste an Teppichen, welche nicht direkt an linien liegen
                     End If
-                    If Not CarpIDColl.Contains(Item.ObjID) Then : CarpIDColl.Add(Item.ObjID) : End If
                 End If
             Next
 
