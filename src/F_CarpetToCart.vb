@@ -240,7 +240,7 @@ Partial Public Class F_CarpetToCart
         Else
             For Each lvi As ListViewItem In LSTV_Carpets.Items
                 If lvi.BackColor = Color.LightSteelBlue Then
-                    Dim tmpVal As String = lvi.Text.ToString
+                    Dim tmpVal As String = lvi.Text
                     If Not selList.Contains(tmpVal) Then selList.Add(tmpVal)
                 End If
             Next

@@ -93,11 +93,11 @@ Public Class myTools
                             ' drawing does not matter.
                             Select Case attRef.Tag.ToUpper()
                                 Case AppSettings.getSharedInstance.Cart_Area.ToUpper
-                                    CartArea = DirectCast(attRef, DBText).TextString
+                                    CartArea = attRef.TextString
                                 Case AppSettings.getSharedInstance.Core.ToUpper
-                                    CartCore = DirectCast(attRef, DBText).TextString
+                                    CartCore = attRef.TextString
                                 Case AppSettings.getSharedInstance.Cart_ID.ToUpper
-                                    CartName = DirectCast(attRef, DBText).TextString
+                                    CartName = attRef.TextString
                                 Case Else
                             End Select
                         End If
@@ -381,13 +381,13 @@ Public Class myTools
                                 Dim attRef As AttributeReference = TrAct.GetObject(attId, OpenMode.ForRead)
                                 Select Case attRef.Tag.ToUpper()
                                     Case AppSettings.getSharedInstance.CarpType_AttrName.ToUpper
-                                        CarpType = DirectCast(attRef, DBText).TextString
+                                        CarpType = attRef.TextString
                                     Case AppSettings.getSharedInstance.CarpPos_AttrName.ToUpper
-                                        CarpPosNr = DirectCast(attRef, DBText).TextString
+                                        CarpPosNr = attRef.TextString
                                     Case AppSettings.getSharedInstance.CarpLength_AttrName.ToUpper
                                         ' An unparseable length leaves 0, which generateGrid
                                         ' treats as an invalid carpet.
-                                        Double.TryParse(DirectCast(attRef, DBText).TextString, CarpLength)
+                                        Double.TryParse(attRef.TextString, CarpLength)
                                     Case Else
                                 End Select
                                 ' The lookup runs after every attribute, so the material reflects
@@ -532,7 +532,7 @@ Public Class myTools
             MyTrans = Database.TransactionManager.StartTransaction
             Dim ms As BlockTableRecord = TORTERIOAcTools.getModelSpace(MyTrans, activeDocument.Database, OpenMode.ForWrite)
             Dim LName As String = AppSettings.getSharedInstance.CartLine_Layername
-            Dim lID As ObjectId = TORTERIOAcTools.createLayer(MyTrans, activeDocument.Database, LName, 7, -1, 0, "", True, True, 0)
+            Dim lID As ObjectId = TORTERIOAcTools.createLayer(MyTrans, activeDocument.Database, LName, 7, -1, 0, "", True, True, False)
             Dim ld As LayerTableRecord = TORTERIOAcTools.getLayerDef(MyTrans, Database, LName, OpenMode.ForRead)
             TORTERIOAcConn.AcSetFocus()
             If Not ld.IsFrozen Then
@@ -557,7 +557,7 @@ Public Class myTools
                         myPolyline.AddVertexAt(myPolyline.NumberOfVertices, New Geometry.Point2d(CartBlock.Position.X, CartBlock.Position.Y), 0, 0, 0)
                         ' Val reads only a point decimal, hence the comma replace. An empty value
                         ' gives 0, and then every carpet is rejected below.
-                        Dim CartAreaVal As Double = Val(TORTERIOAcTools.BlockRefGetAttValue(MyTrans, CartBlock.AttributeCollection, CartArea).ToString().Replace(",", "."))
+                        Dim CartAreaVal As Double = Val(TORTERIOAcTools.BlockRefGetAttValue(MyTrans, CartBlock.AttributeCollection, CartArea).Replace(",", "."))
                         'Start Carpet
                         Dim CurrentCarpetIDCollVertex As New Autodesk.AutoCAD.DatabaseServices.ObjectIdCollection
                         Dim StopIndex As Integer = 0
@@ -589,11 +589,11 @@ Public Class myTools
                                     End If
                                     myPolyline.Draw()
                                     Dim CarpetLengthVal As Double
-                                    CarpetLengthVal = Val(TORTERIOAcTools.BlockRefGetAttValue(MyTrans, CarpetBlock.AttributeCollection, CarpetLength).ToString().Replace(",", "."))
+                                    CarpetLengthVal = Val(TORTERIOAcTools.BlockRefGetAttValue(MyTrans, CarpetBlock.AttributeCollection, CarpetLength).Replace(",", "."))
                                     Dim CarpetCore As Double
                                     ' The core diameter is taken from the cart block, not from the
                                     ' carpet.
-                                    CarpetCore = Val(TORTERIOAcTools.BlockRefGetAttValue(MyTrans, CartBlock.AttributeCollection, Core).ToString().Replace(",", "."))
+                                    CarpetCore = Val(TORTERIOAcTools.BlockRefGetAttValue(MyTrans, CartBlock.AttributeCollection, Core).Replace(",", "."))
                                     Dim CarpetType As String = TORTERIOAcTools.BlockRefGetAttValue(MyTrans, CarpetBlock.AttributeCollection, CarpType)
 
                                     If CarpetLengthVal > 0 Then
@@ -726,7 +726,7 @@ Public Class myTools
             Dim ms As BlockTableRecord = TORTERIOAcTools.getModelSpace(MyTrans, activeDocument.Database, OpenMode.ForWrite)
             Dim LName As String = LayerName
 
-            Dim lID As ObjectId = TORTERIOAcTools.createLayer(MyTrans, activeDocument.Database, LName, 7, -1, 0, "", True, True, 0)
+            Dim lID As ObjectId = TORTERIOAcTools.createLayer(MyTrans, activeDocument.Database, LName, 7, -1, 0, "", True, True, False)
             Dim ld As LayerTableRecord = TORTERIOAcTools.getLayerDef(MyTrans, Database, LName, OpenMode.ForRead)
             If Not ld.IsFrozen Then
                 activeDocument.Database.Clayer = lID 'make layer active
@@ -800,7 +800,7 @@ Public Class myTools
 
                 Dim scl As New Geometry.Scale3d(1, 1, 1)
                 Dim rot As Double = 0.0
-                Dim tmpLayerID As ObjectId = TORTERIOAcTools.createLayer(MyTrans, Database, AppSettings.getSharedInstance.CartLayername, 7, -1, 0, "", True, True, 0)
+                Dim tmpLayerID As ObjectId = TORTERIOAcTools.createLayer(MyTrans, Database, AppSettings.getSharedInstance.CartLayername, 7, -1, 0, "", True, True, False)
                 ' Clayer is set so the insert lands on the cart layer, which assignCart and
                 ' refresh use to select carts.
                 Database.Clayer = tmpLayerID
@@ -876,9 +876,9 @@ Public Class myTools
             Case "Point"
                 ZoomCenter = Point
             Case "Line"
-                tID = (LineList.Item(Integer.Parse(ObjName))).ObjID
+                tID = LineList.Item(Integer.Parse(ObjName)).ObjID
             Case "Carpet"
-                tID = (CarpList.Item(ObjName)).ObjID
+                tID = CarpList.Item(ObjName).ObjID
         End Select
 
 
@@ -913,10 +913,9 @@ Public Class myTools
                 Dim Max As Point3d = Rolle.GeometricExtents.MaxPoint
                 Dim Min As Point3d = Rolle.GeometricExtents.MinPoint
                 Dim Center As Point3d = New Point3d((Max.X + Min.X) / 2, (Max.Y + Min.Y) / 2, 0)
-                ' 1.4285714285714286 is 1/0.7, so the block fills 70% of the view in each
-                ' direction.
-                ZoomHeight = (Max.Y - Min.Y) * 1.4285714285714286 'These two lines ensure that the drawing remains
-                ZoomWidth = (Max.X - Min.X) * 1.4285714285714286 'unstretched (ViewHeight/ViewWidth = ScreenHeight/ScreenWidth)
+                ' The block fills 70% of the view in each direction.
+                ZoomHeight = (Max.Y - Min.Y) * (1 / 0.7) 'These two lines ensure that the drawing remains
+                ZoomWidth = (Max.X - Min.X) * (1 / 0.7) 'unstretched (ViewHeight/ViewWidth = ScreenHeight/ScreenWidth)
                 ZoomCenter = Center
                 Rolle.Highlight()
             ElseIf Line IsNot Nothing Then
@@ -1323,7 +1322,7 @@ Public Class myTools
                 ' the caller to commit.
                 If TrAct Is Nothing Then : TrAct = Database.TransactionManager.StartTransaction() : EndCommit = True : End If
                 Dim ms As BlockTableRecord = TORTERIOAcTools.getModelSpace(TrAct, activeDocument.Database, OpenMode.ForWrite)
-                Dim lid As ObjectId = TORTERIOAcTools.createLayer(TrAct, activeDocument.Database, LayerName, WarnSymColor, -1, 0, "", True, True, 0)
+                Dim lid As ObjectId = TORTERIOAcTools.createLayer(TrAct, activeDocument.Database, LayerName, WarnSymColor, -1, 0, "", True, True, False)
 
                 'delete all Layer Items
                 For Each BlockID As ObjectId In ms
