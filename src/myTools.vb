@@ -71,20 +71,20 @@ Public Class myTools
         Dim SelectFilter As New SelectionFilter(objFilter)
         cartSelection = activeDocument.Editor.SelectAll(SelectFilter)
         Dim oBlockReference As BlockReference = Nothing
-        Dim CartID As ObjectId = Nothing
+        Dim CartObjID As ObjectId = Nothing
         Dim CartCore As String = ""
         Dim CartArea As String = ""
-        Dim CartName As String = ""
+        Dim CartID As String = ""
 
 
         Dim CartPosition As New Point3d
         If cartSelection.Status = PromptStatus.OK Then
             Dim objIDs() As ObjectId = cartSelection.Value.GetObjectIds()
-            For Each MyLn As ObjectId In objIDs
-                If MyLn.IsValid AndAlso Not (MyLn.IsErased) Then
-                    oBlockReference = TryCast(TrAct.GetObject(MyLn, OpenMode.ForRead), BlockReference)
+            For Each CartBlockID As ObjectId In objIDs
+                If CartBlockID.IsValid AndAlso Not (CartBlockID.IsErased) Then
+                    oBlockReference = TryCast(TrAct.GetObject(CartBlockID, OpenMode.ForRead), BlockReference)
                     CartPosition = oBlockReference.Position
-                    CartID = MyLn
+                    CartObjID = CartBlockID
                     Dim attcol As AttributeCollection = oBlockReference.AttributeCollection
                     For Each attId As ObjectId In attcol
                         If attId.IsValid AndAlso Not attId.IsErased Then
@@ -97,17 +97,17 @@ Public Class myTools
                                 Case AppSettings.getSharedInstance.Core.ToUpper
                                     CartCore = attRef.TextString
                                 Case AppSettings.getSharedInstance.Cart_ID.ToUpper
-                                    CartName = attRef.TextString
+                                    CartID = attRef.TextString
                                 Case Else
                             End Select
                         End If
                     Next
                     If ((StartPt - oBlockReference.Position).Length <= Geometry.Tolerance.Global.EqualPoint) Then
-                        retCart = New myCart(CartCore, CartArea, CartName, CartID, CartPosition)
+                        retCart = New myCart(CartCore, CartArea, CartID, CartObjID, CartPosition)
 
                     Else
-                        If Not retCartList.ContainsKey(CartName) Then
-                            retCartList.Add(CartName, New myCart(CartCore, CartArea, CartName, CartID, CartPosition))
+                        If Not retCartList.ContainsKey(CartID) Then
+                            retCartList.Add(CartID, New myCart(CartCore, CartArea, CartID, CartObjID, CartPosition))
                         End If
 
                     End If
@@ -127,8 +127,8 @@ Public Class myTools
         Dim Carpet As BlockReference = Nothing
         Try
             Dim i As Integer = 0
-            For Each MyLn As ObjectId In Selection.Value.GetObjectIds()
-                Carpet = TryCast(TrAct.GetObject(MyLn, OpenMode.ForRead), BlockReference)
+            For Each CarpetID As ObjectId In Selection.Value.GetObjectIds()
+                Carpet = TryCast(TrAct.GetObject(CarpetID, OpenMode.ForRead), BlockReference)
                 retCarpetList.Add(i, New myPtObjPair(Carpet.Position, Carpet.ObjectId))
                 i += 1
             Next
@@ -150,7 +150,7 @@ Public Class myTools
     ''' </summary>
     Public Shared Function getIntersects(ByVal TrAct As Transaction, ByVal Line As myClasses.myLine, ByVal Selection As PromptSelectionResult) As Tuple(Of SortedList(Of Integer, myPtObjPair), SortedList(Of Integer, myPtObjPair))
         Dim retInterSortedList As New SortedList(Of Integer, myPtObjPair)
-        Dim MultiInterSortedList As New SortedList(Of Integer, myPtObjPair)
+        Dim OffLineSortedList As New SortedList(Of Integer, myPtObjPair)
         Dim oBlockReference As BlockReference = Nothing
         Try
 
@@ -167,8 +167,8 @@ Public Class myTools
 
             'Find connected Carpets or if isolated Carpet
 
-            For Each MyLn As ObjectId In Selection.Value.GetObjectIds()
-                oBlockReference = TryCast(TrAct.GetObject(MyLn, OpenMode.ForRead), BlockReference)
+            For Each CarpetID As ObjectId In Selection.Value.GetObjectIds()
+                oBlockReference = TryCast(TrAct.GetObject(CarpetID, OpenMode.ForRead), BlockReference)
                 ' Once every vertex has a carpet no further matching is done, and all remaining
                 ' carpets go to Item2.
                 If Not LineConnList.Count = VertexSortList.Count Then
@@ -190,7 +190,7 @@ Public Class myTools
                 End If
                 'sobald linie für gegebene V nicht in linienliste ist, muss teppich abfrage stimmen
                 If Not LineConnList.Contains(oBlockReference.ObjectId) Then
-                    MultiInterSortedList.Add(Cntr, New myPtObjPair(oBlockReference.Position, oBlockReference.ObjectId))
+                    OffLineSortedList.Add(Cntr, New myPtObjPair(oBlockReference.Position, oBlockReference.ObjectId))
                     Cntr += 1
                 End If
 
@@ -206,7 +206,7 @@ Public Class myTools
                 oBlockReference = Nothing
             End If
         End Try
-        Return New Tuple(Of SortedList(Of Integer, myPtObjPair), SortedList(Of Integer, myPtObjPair))(retInterSortedList, MultiInterSortedList)
+        Return New Tuple(Of SortedList(Of Integer, myPtObjPair), SortedList(Of Integer, myPtObjPair))(retInterSortedList, OffLineSortedList)
     End Function
     ''' <summary>
     ''' Reads the semicolon-separated thickness sheet into name → numeric text. The first record is
@@ -318,19 +318,19 @@ Public Class myTools
                     ' A roll takes a square of side Diameter on the cart floor, so d = 0.626 gives
                     ' 0.392 m². TotalArea adds up in the grid's carpet order and is checked
                     ' against the cart area after each carpet.
-                    Dim cumArea As Double = Math.Round(Diameter ^ 2, 3)
-                    TotalArea += cumArea
+                    Dim CarpetArea As Double = Math.Round(Diameter ^ 2, 3)
+                    TotalArea += CarpetArea
                     'Once the total area exceeds that of the cart, we show it in red
                     If TotalArea > CartArea Then
                         ' TotalArea only grows, so every row from the first overflowing carpet
                         ' onward is red.
                         Dim newCellStyle As New DataGridViewCellStyle
                         newCellStyle.ForeColor = System.Drawing.Color.Red
-                        Dim myIndex As Integer = .Rows.Add(RowCart.ToString, RowCarpetPOS, RowCarpetLength, RowCarpetName, TmpCore, Diameter, cumArea)
+                        Dim myIndex As Integer = .Rows.Add(RowCart.ToString, RowCarpetPOS, RowCarpetLength, RowCarpetName, TmpCore, Diameter, CarpetArea)
                         Dim curRow As DataGridViewRow = .Rows.Item(myIndex)
                         curRow.DefaultCellStyle = newCellStyle
                     Else
-                        .Rows.Add(RowCart.ToString, RowCarpetPOS, RowCarpetLength, RowCarpetName, TmpCore, Diameter, cumArea)
+                        .Rows.Add(RowCart.ToString, RowCarpetPOS, RowCarpetLength, RowCarpetName, TmpCore, Diameter, CarpetArea)
                     End If
                     ' The sum row is added only after the last carpet. A zero-length carpet ends
                     ' the loop first, so that cart then has no sum row.
@@ -365,15 +365,15 @@ Public Class myTools
             For Each Carp In Objects
                 ' Entries without an object ID are skipped.
                 If Carp.Value.ObjID <> Nothing Then
-                    Dim MyLn As ObjectId = Carp.Value.ObjID
+                    Dim CarpetID As ObjectId = Carp.Value.ObjID
                     Dim CarpPos As Point3d = Carp.Value.Position
                     Dim InCartIndex As Integer = Carp.Key
-                    oBlockReference = TryCast(TrAct.GetObject(MyLn, OpenMode.ForRead), BlockReference)
+                    oBlockReference = TryCast(TrAct.GetObject(CarpetID, OpenMode.ForRead), BlockReference)
                     Dim attcol As AttributeCollection = oBlockReference.AttributeCollection
                     Dim CarpType As String = ""
                     Dim CarpPosNr As String = ""
-                    Dim CarpName As String = ""
-                    Dim CarpMaterial As String = ""
+                    Dim CarpCore As String = ""
+                    Dim CarpThickness As String = ""
                     Dim CarpLength As Double = 0.0
                     If attcol IsNot Nothing Then
                         For Each attId As ObjectId In attcol
@@ -390,11 +390,11 @@ Public Class myTools
                                         Double.TryParse(attRef.TextString, CarpLength)
                                     Case Else
                                 End Select
-                                ' The lookup runs after every attribute, so the material reflects
+                                ' The lookup runs after every attribute, so the thickness reflects
                                 ' the type value known after the last valid attribute.
                                 For Each Element As KeyValuePair(Of String, String) In RefData
                                     If CarpType = Element.Key Then
-                                        CarpMaterial = Element.Value.Replace(",", ".")
+                                        CarpThickness = Element.Value.Replace(",", ".")
                                     End If
                                 Next
 
@@ -402,7 +402,7 @@ Public Class myTools
                         Next
                     End If
 
-                    Dim Carpet As New myCarpet(CarpType, CarpLength, CarpPosNr, CarpName, CarpMaterial, InCartIndex, MyLn, CartNumber)
+                    Dim Carpet As New myCarpet(CarpType, CarpLength, CarpPosNr, CarpCore, CarpThickness, InCartIndex, CarpetID, CartNumber)
 
 
                     ' The result is keyed by POS, which must be an integer and unique. A carpet
@@ -541,16 +541,16 @@ Public Class myTools
                 Dim myPolyline As New Polyline
                 Dim AreaSum As Double = 0
 
-                Dim CarpetBLName As String = AppSettings.getSharedInstance.CartBlockname
+                Dim CartBlockName As String = AppSettings.getSharedInstance.CartBlockname
                 Dim CartArea As String = AppSettings.getSharedInstance.Cart_Area
-                Dim CarpetName As String = AppSettings.getSharedInstance.CarpBlockname
+                Dim CarpetBlockName As String = AppSettings.getSharedInstance.CarpBlockname
                 Dim CarpetLength As String = AppSettings.getSharedInstance.CarpLength_AttrName
                 Dim Core As String = AppSettings.getSharedInstance.Core
                 Dim CarpType As String = AppSettings.getSharedInstance.CarpType_AttrName
                 Dim strFormat As String = "0.000m2"
-                Dim CartLine As ObjectId = TORTERIOAcTools.selectSingle_byBlockName(MyTrans, activeDocument, CarpetBLName, "Wagen als Startpunkt wählen: ")
-                If CartLine.IsValid AndAlso Not CartLine.IsErased Then
-                    Dim CartBlock As BlockReference = MyTrans.GetObject(CartLine, OpenMode.ForRead)
+                Dim CartBlockID As ObjectId = TORTERIOAcTools.selectSingle_byBlockName(MyTrans, activeDocument, CartBlockName, "Wagen als Startpunkt wählen: ")
+                If CartBlockID.IsValid AndAlso Not CartBlockID.IsErased Then
+                    Dim CartBlock As BlockReference = MyTrans.GetObject(CartBlockID, OpenMode.ForRead)
                     If CartBlock.Layer.ToUpper = AppSettings.getSharedInstance.CartLayername.ToUpper Then
                         ' The cart insertion point is vertex 0; refresh and getIntersects rely on
                         ' this to find the line's cart.
@@ -562,13 +562,13 @@ Public Class myTools
                         Dim CurrentCarpetIDCollVertex As New Autodesk.AutoCAD.DatabaseServices.ObjectIdCollection
                         Dim StopIndex As Integer = 0
                         Do
-                            Dim CarpetLine As ObjectId = TORTERIOAcTools.selectSingle_byBlockNames(MyTrans, activeDocument, CarpetName, "Teppich wählen: ")
-                            If CarpetLine.IsValid AndAlso Not CarpetLine.IsErased Then
-                                Dim CarpetBlock As BlockReference = MyTrans.GetObject(CarpetLine, OpenMode.ForRead)
+                            Dim CarpetBlockID As ObjectId = TORTERIOAcTools.selectSingle_byBlockNames(MyTrans, activeDocument, CarpetBlockName, "Teppich wählen: ")
+                            If CarpetBlockID.IsValid AndAlso Not CarpetBlockID.IsErased Then
+                                Dim CarpetBlock As BlockReference = MyTrans.GetObject(CarpetBlockID, OpenMode.ForRead)
                                 Dim CarpetPosName As String = AppSettings.getSharedInstance.CarpPos_AttrName
                                 Dim CarpetPos As String = TORTERIOAcTools.BlockRefGetAttValue(MyTrans, CarpetBlock.AttributeCollection, CarpetPosName)
                                 '20221117 Break if carpet is already on a line or 2nd or x selected carpet is already in Carpet vertex coll
-                                If Not Form.tOnLineCarpList.ContainsKey(CarpetPos) AndAlso Not CurrentCarpetIDCollVertex.Contains(CarpetLine) Then
+                                If Not Form.tOnLineCarpList.ContainsKey(CarpetPos) AndAlso Not CurrentCarpetIDCollVertex.Contains(CarpetBlockID) Then
                                     'after above check add carpet to coll
                                     Dim CarpetCoord As Point2d = getRollStart(MyTrans, CarpetBlock).Convert2d(New Plane)
                                     ' getRollStart gives the insertion point when there is no roll
@@ -578,7 +578,7 @@ Public Class myTools
                                     Else
                                         myPolyline.AddVertexAt(myPolyline.NumberOfVertices, New Geometry.Point2d(CarpetBlock.Position.X, CarpetBlock.Position.Y), 0, 0, 0)
                                     End If
-                                    CurrentCarpetIDCollVertex.Add(CarpetLine)
+                                    CurrentCarpetIDCollVertex.Add(CarpetBlockID)
                                     ' The polyline enters model space on the first iteration only;
                                     ' later picks just add vertices to it.
                                     If StopIndex = 0 Then
@@ -606,8 +606,8 @@ Public Class myTools
                                             End If
                                         Next
                                         Dim Diameter As Double = carpetDiameter(CarpetLengthVal, CarpetCore, TmpThickness)
-                                        Dim cumArea As Double = Math.Round(Diameter ^ 2, 3)
-                                        AreaSum += cumArea
+                                        Dim CarpetArea As Double = Math.Round(Diameter ^ 2, 3)
+                                        AreaSum += CarpetArea
                                         ' Because the test is >=, reaching the cart area exactly
                                         ' counts as overflow. The vertex and carpet are then taken
                                         ' back and only the free area is reported. Example: cart
@@ -615,12 +615,12 @@ Public Class myTools
                                         ' the roll is removed and 0.300 is shown free.
                                         If AreaSum >= CartAreaVal Then
                                             myPolyline.RemoveVertexAt(myPolyline.NumberOfVertices - 1)
-                                            CurrentCarpetIDCollVertex.Remove(CarpetLine)
+                                            CurrentCarpetIDCollVertex.Remove(CarpetBlockID)
                                             myPolyline.Draw()
-                                            AreaSum -= cumArea
+                                            AreaSum -= CarpetArea
                                             Dim HF As Double = CartAreaVal - AreaSum
                                             Dim MSG As String
-                                            MSG = vbLf & "Teppich passt nicht mehr auf Wagen. " & Format(HF, strFormat) & " Frei, Teppich: " & Format(cumArea, strFormat)
+                                            MSG = vbLf & "Teppich passt nicht mehr auf Wagen. " & Format(HF, strFormat) & " Frei, Teppich: " & Format(CarpetArea, strFormat)
                                             activeDocument.Editor.WriteMessage(MSG)
                                         End If
                                         activeDocument.Editor.WriteMessage(vbLf & "Kumulierte Fläche: " & Format(AreaSum, strFormat))
@@ -686,10 +686,10 @@ Public Class myTools
         Dim BlockDef As BlockTableRecord = TORTERIOAcTools.getBlockDef(TrAct, Carpet, OpenMode.ForRead, True) 'Blockdefinition
         Dim PointPosInDef As Point3d = Point3d.Origin 'RollenstartPunkt in der Zeichnung des Ursprungsblocks
         If TORTERIOAcTools.BlockRefGetAttRefLike(TrAct, attCol, RollStartPntAttrName, OpenMode.ForRead) IsNot Nothing Then
-            For Each MyLn As ObjectId In BlockDef 'für jedes Element in der DWG des original Blocks
-                Dim Cls As RXClass = MyLn.ObjectClass 'Objektklasse ermitteln
+            For Each ElementID As ObjectId In BlockDef 'für jedes Element in der DWG des original Blocks
+                Dim Cls As RXClass = ElementID.ObjectClass 'Objektklasse ermitteln
                 If Cls.DxfName = "POINT" Then 'Vergleichen ob es sich um punktobjekt handelt
-                    Dim pt As DBPoint = DirectCast(TrAct.GetObject(MyLn, OpenMode.ForRead), DBPoint) 'Nur dann innerhalb der if abfrage den Punkt öffnen um Platz zu sparen
+                    Dim pt As DBPoint = DirectCast(TrAct.GetObject(ElementID, OpenMode.ForRead), DBPoint) 'Nur dann innerhalb der if abfrage den Punkt öffnen um Platz zu sparen
                     PointPosInDef = pt.Position 'Eigentliche Position des PunktObjektes
                     Exit For 'Harter abbruch, sollte immer nur ein Punkt sein
                 End If
@@ -733,10 +733,10 @@ Public Class myTools
 
                 Dim LineObject As ObjectId = TORTERIOAcTools.selectSingle_byGeomName_asID(MyTrans, activeDocument, "Line wählen: ", "AcDbPolyline")
                 Dim oPolyline As Polyline = MyTrans.GetObject(LineObject, OpenMode.ForWrite)
-                Dim CarpetBLName As String = AppSettings.getSharedInstance.CartBlockname
+                Dim CartBlockName As String = AppSettings.getSharedInstance.CartBlockname
                 Dim CartArea As String = AppSettings.getSharedInstance.Cart_Area
 
-                Dim CarpetName As String = AppSettings.getSharedInstance.CarpBlockname
+                Dim CarpetBlockName As String = AppSettings.getSharedInstance.CarpBlockname
 
                 Dim CarpetLength As String = AppSettings.getSharedInstance.CarpLength_AttrName
 
@@ -779,7 +779,7 @@ Public Class myTools
     ''' <summary>
     ''' Inserts the cart block at a picked point on the cart layer.
     ''' </summary>
-    Public Shared Function insertBlock(ByVal Form As F_CarpetToCart) As Boolean   'Teppichblock einfügen
+    Public Shared Function insertBlock(ByVal Form As F_CarpetToCart) As Boolean   'Wagenblock einfügen
         Dim Result As Boolean = True
         Dim btr As BlockTableRecord = Nothing
         Dim activeDocument As Document = Core.Application.DocumentManager.MdiActiveDocument
@@ -807,11 +807,11 @@ Public Class myTools
                 ' The block DWG is looked up two folders above the application directory under
                 ' Symbols\RalsaRen. ".dwg" is appended unless the setting already ends with it,
                 ' ignoring case.
-                Dim ilBlockName As String = My.Computer.FileSystem.CombinePath(My.Application.Info.DirectoryPath, "..\..\Symbols\RalsaRen\" & AppSettings.getSharedInstance.CartBlockname)
-                ilBlockName = If(ilBlockName.ToUpper.EndsWith(".DWG"), ilBlockName, ilBlockName & ".dwg")
+                Dim BlockFileName As String = My.Computer.FileSystem.CombinePath(My.Application.Info.DirectoryPath, "..\..\Symbols\RalsaRen\" & AppSettings.getSharedInstance.CartBlockname)
+                BlockFileName = If(BlockFileName.ToUpper.EndsWith(".DWG"), BlockFileName, BlockFileName & ".dwg")
 
-                If My.Computer.FileSystem.FileExists(ilBlockName) Then
-                    Dim btrID As ObjectId = TORTERIOAcTools.BlockRefInsert(MyTrans, ms, ilBlockName, pt, tmpLayerID, scl, rot, True, MsgTypes.All)
+                If My.Computer.FileSystem.FileExists(BlockFileName) Then
+                    Dim btrID As ObjectId = TORTERIOAcTools.BlockRefInsert(MyTrans, ms, BlockFileName, pt, tmpLayerID, scl, rot, True, MsgTypes.All)
                 Else
                     MsgBox("DWG des einzufügenden Blocks existiert nicht")
                 End If
@@ -1055,37 +1055,37 @@ Public Class myTools
                 Form.tLineList = LineList
 
                 Dim LineAllCarpets As New SortedList(Of Integer, myCarpet)                                      'Lists for LB_line to carps
-                Dim LineOnCarpets As New SortedList(Of Integer, myCarpet)
+                Dim MultiLineCarpets As New SortedList(Of Integer, myCarpet)
                 Dim EmptyVerticesList As New List(Of Point3d)
 
                 Dim LineCounter As Integer
-                Dim Key As String = ""
+                Dim MultiKeys As String = ""
                 If CarpetSelection.Status = PromptStatus.OK Then
 
                     LineCounter = 0
-                    Key = ""
+                    MultiKeys = ""
 
                     For Each Line As KeyValuePair(Of Integer, myLine) In LineList
 
                         LineCounter += 1
                         Form.LB_Lines.Items.Add(Line.Value.Cart.ID)
                         Dim LineIntersections As SortedList(Of Integer, myPtObjPair) = getIntersects(MyTrans, Line.Value, CarpetSelection).Item1               'On Line Intersects
-                        Dim Intersects As SortedList(Of Integer, myPtObjPair) = getIntersects(MyTrans, Line.Value, CarpetSelection).Item2                      'Carpets not on the line
+                        Dim OffLineIntersects As SortedList(Of Integer, myPtObjPair) = getIntersects(MyTrans, Line.Value, CarpetSelection).Item2                      'Carpets not on the line
 
                         'Delete entries from CarpList. If there are isolated carpets between line carpets we delete them
-                        Dim LineIntersectCarpList As SortedList(Of Integer, myCarpet) = readObjects(MyTrans, Intersects, RefData)
+                        Dim OffLineCarpList As SortedList(Of Integer, myCarpet) = readObjects(MyTrans, OffLineIntersects, RefData)
 
                         ' CarpList starts as the first line's off-line carpets. Each further line
                         ' removes keys that are on that line, leaving only carpets connected to no
                         ' line. Keys are POS numbers from readObjects.
-                        If CarpList.Count = 0 Then CarpList = LineIntersectCarpList
+                        If CarpList.Count = 0 Then CarpList = OffLineCarpList
 
 
                         Dim CarpListArray() As KeyValuePair(Of Integer, myCarpet) = CarpList.ToArray
                         ' Runs backwards over a copy, since entries are removed from CarpList
                         ' inside the loop.
                         For n As Integer = CarpListArray.GetUpperBound(0) To 0 Step -1
-                            If Not LineIntersectCarpList.ContainsKey(CarpListArray(n).Key) Then
+                            If Not OffLineCarpList.ContainsKey(CarpListArray(n).Key) Then
                                 CarpList.Remove(CarpListArray(n).Key)
                             End If
                         Next
@@ -1095,20 +1095,20 @@ Public Class myTools
                             Try
                                 ' A POS already taken by an earlier line means one carpet is
                                 ' linked to two carts. It is recorded in tOnMultLineCarpList and
-                                ' in Key, and one summary message follows after all lines.
+                                ' in MultiKeys, and one summary message follows after all lines.
                                 If Not LineAllCarpets.ContainsKey(Element.Key) Then
                                     LineAllCarpets.Add(Element.Key, Element.Value)
                                 Else
-                                    If Not LineOnCarpets.ContainsKey(Element.Key) Then
-                                        LineOnCarpets.Add(Element.Key, Element.Value)
+                                    If Not MultiLineCarpets.ContainsKey(Element.Key) Then
+                                        MultiLineCarpets.Add(Element.Key, Element.Value)
                                         Form.tOnMultLineCarpList.Add(Element.Key.ToString, Element.Value)
                                     End If
-                                    Key &= Element.Key & ","
+                                    MultiKeys &= Element.Key & ","
                                     TORTERIOAcConn.AcSendMessage("Wagen zu Teppich Verbindungen ... offensichtlich Strukturfehler, ein Teppich auf mehreren Wagen" & vbCrLf & "Key: " & Element.Key, True, False, True)
                                 End If
 
                             Catch ex As System.Exception
-                                Key &= Element.Key & ","
+                                MultiKeys &= Element.Key & ","
                                 TORTERIOAcConn.AcSendMessage("Wagen zu Teppich Verbindungen ... offensichtlich Strukturfehler, ein Teppich auf mehreren Wagen" & vbCrLf & "Key: " & Element.Key, True, False, True)
                             End Try
                         Next
@@ -1120,10 +1120,10 @@ Public Class myTools
                         Next
 
                         If Not String.IsNullOrWhiteSpace(AppSettings.getSharedInstance.Cart_Area) Then
-                            Dim ReturnBool As Boolean = False
+                            Dim ClearRows As Boolean = False
                             ' Only the first line clears the grid; the others append.
-                            If LineCounter = 1 Then : ReturnBool = True : End If
-                            If Not generateGrid(Line, LineCarpetList, RefData, Form, ReturnBool) Then    'Nur die linienteppiche abfragen
+                            If LineCounter = 1 Then : ClearRows = True : End If
+                            If Not generateGrid(Line, LineCarpetList, RefData, Form, ClearRows) Then    'Nur die linienteppiche abfragen
                                 Debug.Print("Flächenrechnung abgebrochen: ungültiger Teppich")
                             End If
                         Else
@@ -1131,8 +1131,8 @@ Public Class myTools
                         End If
                     Next
 
-                    If Not String.IsNullOrEmpty(Key) Then
-                        MsgBox("Wagen zu Teppich Verbindungen ... offensichtlich Strukturfehler, ein Teppich auf mehreren Wagen" & vbCrLf & "Keys: " & Key)
+                    If Not String.IsNullOrEmpty(MultiKeys) Then
+                        MsgBox("Wagen zu Teppich Verbindungen ... offensichtlich Strukturfehler, ein Teppich auf mehreren Wagen" & vbCrLf & "Keys: " & MultiKeys)
                     End If
 
                     For Each Item As myCarpet In LineAllCarpets.Values
@@ -1422,9 +1422,9 @@ Public Class myTools
             End If
             ' An existing first sheet with no content is removed.
             If pkg.Workbook.Worksheets.Count > 0 Then
-                Dim dim2 As ExcelAddressBase = pkg.Workbook.Worksheets(1).Dimension
+                Dim FirstDim As ExcelAddressBase = pkg.Workbook.Worksheets(1).Dimension
 
-                If dim2 Is Nothing Then
+                If FirstDim Is Nothing Then
                     pkg.Workbook.Worksheets.Delete(1)
                 End If
             End If
@@ -1436,14 +1436,14 @@ Public Class myTools
                 i += 1
             Next
 
-            Dim x As Integer = 2
+            Dim rowNr As Integer = 2
             For Each row As DataGridViewRow In Grid.Rows
-                Dim y As Integer = 1
+                Dim colNr As Integer = 1
                 For Each cell As DataGridViewCell In row.Cells
-                    oWS.Cells(x, y).Value = cell.Value
-                    y += 1
+                    oWS.Cells(rowNr, colNr).Value = cell.Value
+                    colNr += 1
                 Next
-                x += 1
+                rowNr += 1
             Next
 
             ' Nothing reaches the file unless Save is reached.
