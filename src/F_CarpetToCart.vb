@@ -58,20 +58,20 @@ Partial Public Class F_CarpetToCart
         My.Settings.Save()
     End Sub
 
-    Private Sub B_FileBrowser_Click(sender As Object, e As EventArgs) Handles B_BrowseImport.Click
-        Dim texPath As String = "c:\"
+    Private Sub B_BrowseImport_Click(sender As Object, e As EventArgs) Handles B_BrowseImport.Click
+        Dim initialDir As String = "c:\"
         ' Falls back to c:\ when the box is empty or its folder no longer exists.
         If Not String.IsNullOrWhiteSpace(TXT_SheetPath.Text) Then
             Dim dir As String = IO.Path.GetDirectoryName(TXT_SheetPath.Text)
             Dim dirExists As Boolean = My.Computer.FileSystem.DirectoryExists(dir)
             If dirExists Then
-                texPath = dir
+                initialDir = dir
             End If
         End If
         Dim fBrowser As New OpenFileDialog() With {
         .Filter = "Work Sheet|*.xls;*.xlsx;*.xml;*.csv|Alle Dateien (*.*)|*.*",
         .FilterIndex = 1,
-        .InitialDirectory = texPath,
+        .InitialDirectory = initialDir,
         .Multiselect = False}
         If fBrowser.ShowDialog = DialogResult.OK Then
             TXT_SheetPath.Text = fBrowser.FileName
@@ -165,18 +165,18 @@ Partial Public Class F_CarpetToCart
     End Sub
 
     Private Sub B_BrowseExport_Click(sender As Object, e As EventArgs) Handles B_BrowseExport.Click
-        Dim texPath As String = "c:\"
+        Dim initialDir As String = "c:\"
         If Not String.IsNullOrWhiteSpace(TXT_ExportPath.Text) Then
             Dim dir As String = IO.Path.GetDirectoryName(TXT_ExportPath.Text)
             Dim dirExists As Boolean = My.Computer.FileSystem.DirectoryExists(dir)
             If dirExists Then
-                texPath = dir
+                initialDir = dir
             End If
         End If
         Dim fBrowser As New OpenFileDialog() With {
         .Filter = "Work Sheet|*.xls;*.xlsx;*.xml;*.csv|Alle Dateien (*.*)|*.*",
         .FilterIndex = 1,
-        .InitialDirectory = texPath,
+        .InitialDirectory = initialDir,
         .Multiselect = False}
         If fBrowser.ShowDialog = DialogResult.OK Then
             TXT_ExportPath.Text = fBrowser.FileName
@@ -184,7 +184,6 @@ Partial Public Class F_CarpetToCart
     End Sub
 
     Private Sub LB_Lines_MouseClick(sender As Object, e As MouseEventArgs) Handles LB_Lines.MouseClick
-        'THE FULL FUNCTIONALITY FOR CLICKING COMES HERE
         If LB_Lines.Items.Count > 0 Then
             Dim selectedLineIndex As Integer = LB_Lines.SelectedIndex
             ' With no valid selection, the first cart is used.
@@ -200,13 +199,13 @@ Partial Public Class F_CarpetToCart
             Try
                 ' Val reads only the leading number, so "12 (leer)" gives 12.
                 Dim selectedLineNR As Integer = Val(LB_Lines.SelectedItem.ToString)
-                Dim lineList As New List(Of Integer)
+                Dim carpetIndices As New List(Of Integer)
 
                 For i As Integer = 0 To LSTV_Carpets.Items.Count - 1
                     Dim tmpCarp As String = LSTV_Carpets.Items.Item(i).Text
                     If tOnLineCarpList.ContainsKey(tmpCarp) Then
                         If tOnLineCarpList(tmpCarp).Cart = selectedLineNR Then
-                            lineList.Add(i)
+                            carpetIndices.Add(i)
                         End If
                     End If
                 Next
@@ -215,12 +214,12 @@ Partial Public Class F_CarpetToCart
                 For Each lvi As ListViewItem In LSTV_Carpets.Items
                     If lvi.BackColor = Color.LightSteelBlue Then lvi.BackColor = Color.White
                 Next
-                For Each lstvIndex In lineList
+                For Each lstvIndex In carpetIndices
                     LSTV_Carpets.Items.Item(lstvIndex).BackColor = Color.LightSteelBlue
                 Next
-                If lineList.Count > 0 Then
-                    LSTV_Carpets.Items(lineList(0)).Selected = True
-                    LSTV_Carpets.EnsureVisible(lineList(0))
+                If carpetIndices.Count > 0 Then
+                    LSTV_Carpets.Items(carpetIndices(0)).Selected = True
+                    LSTV_Carpets.EnsureVisible(carpetIndices(0))
                 End If
             Catch ex As Exception
                 Debug.Print("selection error: " & ex.Message)
@@ -231,7 +230,6 @@ Partial Public Class F_CarpetToCart
     End Sub
 
     Private Sub LSTV_Carpets_SelectedIndexChanged(sender As Object, e As EventArgs) Handles LSTV_Carpets.SelectedIndexChanged
-        'THIS IS THE PART WHERE THE CARPETS ARE HIGHLIGHTED ACCORDING TO THIER PLACEMENTS IN A RUNNER
         Dim selList As New List(Of String)
         ' In single-select mode the user clicked a carpet. Otherwise, every carpet marked
         ' LightSteelBlue by the cart click gets its grid row highlighted.
@@ -283,7 +281,7 @@ Partial Public Class F_CarpetToCart
             If LSTV_Carpets.MultiSelect Then LSTV_Carpets.MultiSelect = False
             If LSTV_Carpets.SelectedItems.Count > 0 Then
                 Dim selectedCarp As String = LSTV_Carpets.SelectedItems(0).Text
-                Dim tmpCartList As New List(Of String)
+                Dim sameCartCarps As New List(Of String)
                 If tOnLineCarpList.ContainsKey(selectedCarp)
                     Dim tmpCart As String = tOnLineCarpList(selectedCarp).Cart.ToString
                     ' Matches only list entries that are exactly the cart number.
@@ -294,7 +292,7 @@ Partial Public Class F_CarpetToCart
                         Dim tmpCarp As String = LSTV_Carpets.Items(i).Text
                         If tOnLineCarpList.ContainsKey(tmpCarp)
                             If tOnLineCarpList(tmpCarp).Cart.ToString = tmpCart Then
-                                If Not tmpCartList.Contains(tmpCarp) AndAlso tmpCarp <> selectedCarp Then tmpCartList.Add(tmpCarp)
+                                If Not sameCartCarps.Contains(tmpCarp) AndAlso tmpCarp <> selectedCarp Then sameCartCarps.Add(tmpCarp)
                             End If
                         End If
                     Next
@@ -306,7 +304,7 @@ Partial Public Class F_CarpetToCart
                 Dim redLine As New DataGridViewCellStyle With {.BackColor = Color.FromArgb(252, 228, 214)}
                 Dim defBGColor As New DataGridViewCellStyle With {.BackColor = Color.White}
                 For Each dgvRow As DataGridViewRow In DGV_Result.Rows
-                    If tmpCartList.Contains(dgvRow.Cells(1).Value.ToString) Then
+                    If sameCartCarps.Contains(dgvRow.Cells(1).Value.ToString) Then
                         dgvRow.DefaultCellStyle = orangeLine
                     ElseIf dgvRow.Cells(1).Value.ToString = selectedCarp Then
                         dgvRow.DefaultCellStyle = redLine
@@ -319,30 +317,30 @@ Partial Public Class F_CarpetToCart
     End Sub
 
     Private Sub B_HatchReload_Click(sender As Object, e As EventArgs) Handles B_HatchReload.Click
-        Dim remIDs As New ObjectIdCollection
-        Dim empIDs as New ObjectIdCollection
+        Dim offLineIDs As New ObjectIdCollection
+        Dim multiLineIDs as New ObjectIdCollection
         For Each curCarp In tAllCarpList.Values
-            ' remIDs collects carpets on no cart at all, and empIDs collects carpets on several
-            ' carts. refreshHatch receives them in that order.
+            ' offLineIDs collects carpets on no cart at all, and multiLineIDs carpets on several carts.
+            ' refreshHatch receives them in that order.
             If Not tOnLineCarpList.ContainsKey(curCarp.Pos) AndAlso Not tOnMultLineCarpList.ContainsKey(curCarp.Pos)
-                remIDs.Add(curCarp.ObjID)
+                offLineIDs.Add(curCarp.ObjID)
             End If
         Next
         For Each curCarp in tOnMultLineCarpList.Values
-            empIDs.Add(curCarp.ObjID)
+            multiLineIDs.Add(curCarp.ObjID)
         Next
-        refreshHatch(remIDs,empIDs)
+        refreshHatch(offLineIDs,multiLineIDs)
         TORTERIOAcConn.AcSendCommand("_REGEN" & vbCr)
     End Sub
 
     ''' <summary>
     ''' Either checkbox rebuilds the carpet list from both current check states.
     ''' </summary>
-    Private Sub CHK_CarpInCart_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_CarpNotInCart.CheckedChanged
+    Private Sub CHK_CarpNotInCart_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_CarpNotInCart.CheckedChanged
         reloadCarpetList()
     End Sub
 
-    Private Sub CHK_CarpNotInCart_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_CarpInCart.CheckedChanged
+    Private Sub CHK_CarpInCart_CheckedChanged(sender As Object, e As EventArgs) Handles CHK_CarpInCart.CheckedChanged
         reloadCarpetList()
     End Sub
 
@@ -401,19 +399,19 @@ Partial Public Class F_CarpetToCart
     ''' missing-assignment symbol (1). An empty list is skipped.
     ''' </summary>
     Private Sub B_CreateSymbols_Click(sender As Object, e As EventArgs) Handles B_CreateSymbols.Click
-        Dim remIDs As New ObjectIdCollection
-        Dim empIDs as New ObjectIdCollection
+        Dim multiLineIDs As New ObjectIdCollection
+        Dim offLineIDs as New ObjectIdCollection
         If tOnMultLineCarpList.Count > 0
             For Each curCarp In tOnMultLineCarpList.Values
-                remIDs.Add(curCarp.ObjID)
+                multiLineIDs.Add(curCarp.ObjID)
             Next
-            warningSymbol(remIDs,2,Nothing,1)
+            warningSymbol(multiLineIDs,2,Nothing,1)
         End If
         If tOffLineCarpetList.Count > 0
             For Each curCarp in tOffLineCarpetList.Values
-                empIDs.Add(curCarp.ObjID)
+                offLineIDs.Add(curCarp.ObjID)
             Next
-            warningSymbol(empIDs,1,Nothing,1)
+            warningSymbol(offLineIDs,1,Nothing,1)
         End If
     End Sub
 
