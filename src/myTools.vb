@@ -811,7 +811,7 @@ Public Class myTools
                 BlockFileName = If(BlockFileName.ToUpper.EndsWith(".DWG"), BlockFileName, BlockFileName & ".dwg")
 
                 If My.Computer.FileSystem.FileExists(BlockFileName) Then
-                    Dim btrID As ObjectId = TORTERIOAcTools.BlockRefInsert(MyTrans, ms, BlockFileName, pt, tmpLayerID, scl, rot, True, MsgTypes.All)
+                    TORTERIOAcTools.BlockRefInsert(MyTrans, ms, BlockFileName, pt, tmpLayerID, scl, rot, True, MsgTypes.All)
                 Else
                     MsgBox("DWG des einzufügenden Blocks existiert nicht")
                 End If
