@@ -71,7 +71,6 @@ Public Class myTools
         Dim SelectFilter As New SelectionFilter(objFilter)
         cartSelection = activeDocument.Editor.SelectAll(SelectFilter)
         Dim oBlockReference As BlockReference = Nothing
-        Dim CartObjID As ObjectId = Nothing
         Dim CartCore As String = ""
         Dim CartArea As String = ""
         Dim CartID As String = ""
@@ -80,11 +79,10 @@ Public Class myTools
         Dim CartPosition As New Point3d
         If cartSelection.Status = PromptStatus.OK Then
             Dim objIDs() As ObjectId = cartSelection.Value.GetObjectIds()
-            For Each CartBlockID As ObjectId In objIDs
-                If CartBlockID.IsValid AndAlso Not (CartBlockID.IsErased) Then
-                    oBlockReference = TryCast(TrAct.GetObject(CartBlockID, OpenMode.ForRead), BlockReference)
+            For Each CartObjID As ObjectId In objIDs
+                If CartObjID.IsValid AndAlso Not (CartObjID.IsErased) Then
+                    oBlockReference = TryCast(TrAct.GetObject(CartObjID, OpenMode.ForRead), BlockReference)
                     CartPosition = oBlockReference.Position
-                    CartObjID = CartBlockID
                     Dim attcol As AttributeCollection = oBlockReference.AttributeCollection
                     For Each attId As ObjectId In attcol
                         If attId.IsValid AndAlso Not attId.IsErased Then
