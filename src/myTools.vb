@@ -1067,8 +1067,9 @@ Public Class myTools
 
                         LineCounter += 1
                         Form.LB_Lines.Items.Add(Line.Value.Cart.ID)
-                        Dim LineIntersections As SortedList(Of Integer, myPtObjPair) = getIntersects(MyTrans, Line.Value, CarpetSelection).Item1               'On Line Intersects
-                        Dim OffLineIntersects As SortedList(Of Integer, myPtObjPair) = getIntersects(MyTrans, Line.Value, CarpetSelection).Item2                      'Carpets not on the line
+                        Dim LineSplit As Tuple(Of SortedList(Of Integer, myPtObjPair), SortedList(Of Integer, myPtObjPair)) = getIntersects(MyTrans, Line.Value, CarpetSelection)
+                        Dim LineIntersections As SortedList(Of Integer, myPtObjPair) = LineSplit.Item1               'On Line Intersects
+                        Dim OffLineIntersects As SortedList(Of Integer, myPtObjPair) = LineSplit.Item2                      'Carpets not on the line
 
                         'Delete entries from CarpList. If there are isolated carpets between line carpets we delete them
                         Dim OffLineCarpList As SortedList(Of Integer, myCarpet) = readObjects(MyTrans, OffLineIntersects, RefData)
