@@ -47,10 +47,7 @@ End Class
 Public Class SettingsTests
     <Fact>
     Public Sub PropertyGridRefusesForbiddenCharactersAndSavesGoodValues()
-        Configure()
-        OpenDrawing()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = StartForm())
+        Dim form = StartedForm()
         Dim root = form.PG_Settings.SelectedGridItem
         Do While root.Parent IsNot Nothing
             root = root.Parent

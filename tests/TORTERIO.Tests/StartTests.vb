@@ -25,10 +25,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub FormOpensWithSettingsAndBringsBackItsPaths()
-        Configure()
-        OpenDrawing()
-        Dim form As F_CarpetToCart = Nothing
-        Run(Sub() form = StartForm())
+        Dim form = StartedForm()
         Assert.Equal("TORTERIO", form.Text)
         Assert.Same(TORTERIO.myClasses.AppSettings.getSharedInstance, form.PG_Settings.SelectedObject)
         Dim export = Path.GetTempFileName()

@@ -78,12 +78,18 @@ Public Module TestHost
     End Function
 
     ''' <summary>The form started on the drawing (the example when none is named) with the example
-    ''' sheet, reloaded; the messages on the way are closed.</summary>
-    Public Function LoadedForm(Optional drawing As String = Nothing) As F_CarpetToCart
+    ''' settings; the messages on the way are closed.</summary>
+    Public Function StartedForm(Optional drawing As String = Nothing) As F_CarpetToCart
         Configure()
         OpenDrawing(drawing)
         Dim form As F_CarpetToCart = Nothing
         Run(Sub() form = StartForm())
+        Return form
+    End Function
+
+    ''' <summary>The started form with the example sheet, reloaded.</summary>
+    Public Function LoadedForm(Optional drawing As String = Nothing) As F_CarpetToCart
+        Dim form = StartedForm(drawing)
         form.TXT_SheetPath.Text = Example("Dicken.csv")
         Run(Sub() form.B_Refresh.PerformClick())
         Return form
